@@ -1718,10 +1718,10 @@ ErrorHandler:
                     Select Case str1
                         Case "Cz"
                             Bx = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.GetEncoding("Windows-1250"), B)
-                            Bx(1) = 0
+                            ReDim Preserve Bx(1)
                         Case "Ge"
                             Bx = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.GetEncoding("Windows-1252"), B)
-                            Bx(1) = 0
+                            ReDim Preserve Bx(1)
                         ' Every other culture sends "?" (&H3F) for any code above 128.
                         Case Else
                             Bx(1) = 0
