@@ -81,7 +81,7 @@ Public Class sfrmUserList
             Select Case P(64)
                 Case 0, 1
                     .Items.AddRange(New Object() {"A"})
-                    .Width = 0
+                    .Visible = False
                 Case 2
                     .Items.AddRange(New Object() {"A", "B"})
                 Case 3
