@@ -3,7 +3,6 @@ Public Class sfrmNewID
     ' 對話方塊設定成像是接受時，例如 ' 這就是 OK 按鈕的方法。
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
-        Me.DialogResult = System.Windows.Forms.DialogResult.OK
         ' An empty ID is not saved; the current ID is put back and selected for editing.
         If Me.TextBox1.Text = "" Then
             Me.TextBox1.Text = Us(mI)
@@ -11,9 +10,10 @@ Public Class sfrmNewID
             Me.TextBox1.SelectionLength = Me.TextBox1.Text.Length
             Me.TextBox1.Focus()
         Else
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Us(mI) = Me.TextBox1.Text
             ' The partition is saved only together with a non-empty ID.
-            P(mI) = CByte(Me.ComboBox1.Text)
+            P(mI) = Asc(Me.ComboBox1.Text) - 65
             Me.Close()
         End If
     End Sub
@@ -44,6 +44,6 @@ Public Class sfrmNewID
         End If
         ' The dialog opens showing the stored ID and partition for index mI.
         Me.TextBox1.Text = Us(mI)
-        Me.ComboBox1.Text = CStr(P(mI))
+        Me.ComboBox1.Text = Chr(65 + P(mI))
     End Sub
 End Class
