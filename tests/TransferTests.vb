@@ -52,6 +52,10 @@ Public Class TransferTests
         Try
             Terminal.Lines.Clear()
             Assert.Equal(New Byte() {Asc("B"), &HE4, Asc("r"), 0}, SendProgram("b.txt", ProgramFile.Make("Bär")).Skip(1).Take(4))
+            ' Shift-JIS has no "ä": one byte, "?".
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ja-JP")
+            Terminal.Lines.Clear()
+            Assert.Equal(New Byte() {Asc("B"), Asc("?"), Asc("r"), 0}, SendProgram("c.txt", ProgramFile.Make("Bär")).Skip(1).Take(4))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try

@@ -1718,10 +1718,8 @@ ErrorHandler:
                     Select Case str1
                         Case "Cz"
                             Bx = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.GetEncoding("Windows-1250"), B)
-                            ReDim Preserve Bx(1)
                         Case "Ge"
                             Bx = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.GetEncoding("Windows-1252"), B)
-                            ReDim Preserve Bx(1)
                         ' Every other culture sends "?" (&H3F) for any code above 128.
                         Case Else
                             Bx(1) = 0
@@ -1729,6 +1727,9 @@ ErrorHandler:
                             Return Bx
                     End Select
             End Select
+            ' A character that the code page holds in one byte, or sends as "?", converts to a
+            ' single byte. Bx keeps two elements so the callers' test of Bx(1) reads it as zero.
+            ReDim Preserve Bx(1)
             Return Bx
         Else
             Bx(1) = 0
