@@ -53,6 +53,19 @@ Public Class UserListTests
     End Sub
 
     <Fact>
+    Public Sub ClearingAnIDKeepsTheUsersAfterItInTheNextSlots()
+        HoldUsers()
+        Entry("3003", 0, 1).CopyTo(Terminal.UserTable, 32)
+        Assert.Equal("OK", Call_(Sub(f) Dialogs.Type(f, "1001"),
+                                 Sub(f)
+                                     Grid(f).Rows(1).Cells(0).Value = ""
+                                     Dialogs.Click(f, "OK")
+                                 End Sub))
+        AssertCommands("H"c, "h"c)
+        Assert.Equal(Entry("1001", 0, 0).Concat(Entry("3003", 0, 1)).Concat(New Byte(991) {}), Terminal.UserTable)
+    End Sub
+
+    <Fact>
     Public Sub UserLoginAsksForANewIDAndWritesIt()
         HoldUsers()
         Assert.Equal("OK", Call_(Sub(f) Dialogs.Type(f, "2002"), Sub(f) Dialogs.Type(f, "2345")))

@@ -29,6 +29,12 @@ Public Class sfrmUserList
 
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
 
+        ' Rows whose User ID was cleared are dropped, so the users stay in consecutive slots:
+        ' loading stops at the first empty slot, and an empty first slot reads as an empty table.
+        For inb = DataGridView1.Rows.Count - 1 To 0 Step -1
+            If DataGridView1.Rows(inb).Cells(0).Value = "" And Not DataGridView1.Rows(inb).IsNewRow Then DataGridView1.Rows.RemoveAt(inb)
+        Next
+
         ' Exactly slots 0 to 63 are written. Slots past the last grid row are cleared, and grid
         ' rows beyond 64 are not stored.
         For inb = 0 To 63
