@@ -447,6 +447,8 @@ ErrorHandler:
                             MsgBox("Exceed the maximum lookup record! Please reduce your lookup file.")
                     End Select
                 End If
+            Else
+                If SerialPort1.IsOpen Then SerialPort1.Close()
             End If
         Catch ex As Exception
             Progress.Close()
@@ -1505,6 +1507,8 @@ ErrorHandler:
                 Loop
                 mD = SerialPort1.ReadExisting
                 If Len(mD) <> 6 Then
+                    If SerialPort1.IsOpen Then SerialPort1.Close()
+                    Progress.Close()
                     Select Case My.Application.Culture.EnglishName
                         Case "Chinese (Taiwan)"
                             MsgBox("通訊錯誤！")
@@ -1532,9 +1536,8 @@ ErrorHandler:
                 ' limit on the whole transfer.
                 Do While I < mLen
                     If SerialPort1.BytesToRead > 0 Then
-                        temp = SerialPort1.BytesToRead
-                        SerialPort1.Read(X, I, temp)
-                        I = I + temp
+                        temp = Math.Min(SerialPort1.BytesToRead, mLen - I)
+                        I = I + SerialPort1.Read(X, I, temp)
                         rt = My.Computer.Clock.TickCount
                     End If
                     Progress.ProgressBar1.Value = I
