@@ -88,6 +88,7 @@ Public Class TransferTests
         End Using
         Assert.False(Control.DownloadLookup("", ""))
         Assert.False(Control.DownloadLookup("", Path.Combine(mDir, "missing.txt")))
+        Assert.False(Control.DownloadLookup("", WriteFile("empty.txt", {})))
         AssertCommands("K"c)
         Assert.Empty(Terminal.LookupRecords)
     End Sub

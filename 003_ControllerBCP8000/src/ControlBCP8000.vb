@@ -317,8 +317,8 @@ ErrorHandler:
 
     ''' <summary>
     ''' DownloadLookup sends the file's bytes unchanged, one record at a time, where a record ends
-    ''' at CR LF. A password over 10 characters, an empty path or a missing file return False
-    ''' without a message.
+    ''' at CR LF. A password over 10 characters, an empty path, a missing file or one shorter than
+    ''' two bytes return False without a message.
     ''' </summary>
     Function DownloadLookup(ByVal mPass As String, ByVal mFile As String) As Boolean
         Dim data() As Byte
@@ -337,9 +337,10 @@ ErrorHandler:
         If Not My.Computer.FileSystem.FileExists(mFile) Then Return False
 
         data = My.Computer.FileSystem.ReadAllBytes(mFile)
-        ' A file shorter than two bytes throws here, outside Try. Without a trailing CR LF, the
-        ' count starts at 1 to include the unterminated last record, and a CR LF is sent after the
-        ' data.
+        ' A file shorter than two bytes holds no record and returns False. Without a trailing CR
+        ' LF, the count starts at 1 to include the unterminated last record, and a CR LF is sent
+        ' after the data.
+        If data.Length < 2 Then Return False
         If data(data.Length - 2) = &HD And data(data.Length - 1) = &HA Then
             mFIndex = 0
             mEndOfFile = True
