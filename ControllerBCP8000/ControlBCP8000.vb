@@ -97,7 +97,7 @@ Public Class ControlBCP8000
         Dim I As Integer, J As Integer, bM As String
         ' These lines run before On Error is set. A missing file, or one shorter than three
         ' characters, therefore throws to the caller instead of returning False.
-        Dim mF As String = My.Computer.FileSystem.ReadAllText(mFileName).ToString
+        Dim mF As String = My.Computer.FileSystem.ReadAllText(mFileName)
         bM = mF.Substring(2, 1)
         Dim bK() As Byte = {&H11, &H0, &HFF, &H3E, &H0, &H8, &H2, &H92, &H4, &H0, &H1, &H1, &HF7, &H3, &H0, &H18,
                             &H4, &H30, &H0, &H2, &H18, &H0, &H2, &H28, &H0, &H2, &H28, &H0, &H0, &H0, &H0, &H0,
@@ -107,7 +107,6 @@ Public Class ControlBCP8000
                             &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0,
                             &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0,
                             &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H2, &H0, &H33, &H0, &H63, &H8}
-        Dim tempF() As Byte = bK
         On Error GoTo ErrorHandler
         For I = 0 To 9
             dMenu(I) = New MenuArchive
@@ -199,7 +198,7 @@ Public Class ControlBCP8000
             Next
         Else
             For I = 0 To 127
-                M(I) = tempF(I)
+                M(I) = bK(I)
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
             Next
         End If
@@ -327,7 +326,6 @@ ErrorHandler:
         Dim mCR As Boolean
         Dim mEndOfFile As Boolean
         Dim mIndex As Long
-        Dim mP As Long
         Dim mFIndex As Long
 
         mCR = False
@@ -636,7 +634,7 @@ ErrorHandler:
                         mProgress = mProgress + 1
                         Progress.ProgressBar1.Value = mProgress
 
-                        Data = New [Byte](17) {}
+                        ReDim Data(17)
                         N = 0
                         mLen = Len(dForm(J).Prompt(I))
                         For K = 1 To mLen
@@ -1694,7 +1692,6 @@ ErrorHandler:
     ''' </summary>
     Private Function ConvertCode(ByVal mT As Integer) As Byte()
         Dim B(1) As Byte
-        Dim str As String
         Dim Bx(1) As Byte
         ' The test is "> 128", so code 128 itself passes through unchanged as one byte.
         If mT > 128 Then
@@ -1705,8 +1702,7 @@ ErrorHandler:
 
             ' The target code page follows the PC's culture, not any terminal setting. The same
             ' file can therefore send different bytes from different PCs.
-            str = My.Application.Culture.EnglishName
-            Select Case str
+            Select Case My.Application.Culture.EnglishName
                 Case "Chinese (Taiwan)"
                     Bx = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.GetEncoding("big5"), B)
                 Case "Chinese (People's Republic of China)"
@@ -1718,8 +1714,7 @@ ErrorHandler:
                 Case Else
                     ' Only the first two letters of the culture name are compared, so "Cz" and
                     ' "Ge" match any Czech or German culture.
-                    Dim str1 As String = (My.Application.Culture.EnglishName).Substring(0, 2)
-                    Select Case str1
+                    Select Case My.Application.Culture.EnglishName.Substring(0, 2)
                         Case "Cz"
                             Bx = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.GetEncoding("Windows-1250"), B)
                         Case "Ge"
@@ -1977,8 +1972,7 @@ ErrorHandler:
             ' written.
             SerialPort1.Write(UD, 0, 1024)
             If SerialPort1.IsOpen Then SerialPort1.Close()
-            mS = "OK"
-            Return mS
+            Return "OK"
         Catch ex As System.Exception
             If SerialPort1.IsOpen Then SerialPort1.Close()
             RaiseEvent CommunicationError()
