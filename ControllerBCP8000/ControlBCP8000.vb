@@ -14,8 +14,8 @@ Public Class ControlBCP8000
     Private mPassword As String
     Private mConfigFileName As String
     ''' <summary>
-    ''' ACK is sent back by KernelVersion and ReceiveData. The byte value 6 tested after each read
-    ''' is the same code.
+    ''' ACK is the reply each read after a command or block is tested against. KernelVersion and
+    ''' ReceiveData also send it back.
     ''' </summary>
     Const ACK As Char = ChrW(6)
     Dim mUploadRecords As System.Text.StringBuilder
@@ -377,7 +377,7 @@ ErrorHandler:
 
             ' ReadByte throws TimeoutException after ReadTimeout. The Catch then raises
             ' CommunicationError instead of showing the connection message.
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 ' The record count goes out as three bytes, most significant first, so 70000 is
                 ' sent as 1, 17, 112. A count above 16777215 does not fit the first byte and
                 ' throws.
@@ -391,7 +391,7 @@ ErrorHandler:
                 SerialPort1.ReadTimeout = 3000
                 ' A second ACK means the terminal accepted the count. Anything else shows the
                 ' message about exceeding the maximum number of lookup records.
-                If SerialPort1.ReadByte = 6 Then
+                If SerialPort1.ReadByte = AscW(ACK) Then
                     Progress.Show()
                     Progress.Text = ">>> Downloading data . . . . . ."
                     Progress.ProgressBar1.Maximum = data.Length
@@ -409,7 +409,7 @@ ErrorHandler:
                             SerialPort1.ReadTimeout = 3000
                             ' Each record must be acknowledged within 3 s before the next byte is
                             ' sent.
-                            If SerialPort1.ReadByte <> 6 Then
+                            If SerialPort1.ReadByte <> AscW(ACK) Then
                                 If SerialPort1.IsOpen Then SerialPort1.Close()
                                 Progress.Close()
                                 Return False
@@ -424,7 +424,7 @@ ErrorHandler:
                         data1(0) = &HA
                         SerialPort1.Write(data1, 0, 1)
                         SerialPort1.ReadTimeout = 3000
-                        If SerialPort1.ReadByte <> 6 Then
+                        If SerialPort1.ReadByte <> AscW(ACK) Then
                             If SerialPort1.IsOpen Then SerialPort1.Close()
                             Progress.Close()
                             Return False
@@ -483,7 +483,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "M")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Progress.Show()
                 Progress.Text = ">>> Downloading data . . . . . ."
                 Progress.ProgressBar1.Maximum = 12339
@@ -911,7 +911,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "C")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 ' No reply is read after the new password. True therefore means it was written
                 ' after the ACK, not that the terminal stored it. The same holds for the other
@@ -981,7 +981,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "R")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(temp, 0, 7)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1023,7 +1023,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "A")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 ' The minutes are written as one character through the port's text encoding, which
                 ' maps codes 0 to 60 to the same byte value.
@@ -1070,7 +1070,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "L")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(B, 0, 1)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1112,7 +1112,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "B")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(B, 0, 1)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1155,7 +1155,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "T")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(B, 0, 1)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1206,7 +1206,7 @@ ErrorHandler:
             If fInfo.Length = 65536 Then
                 SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "N")
                 SerialPort1.ReadTimeout = 10000
-                If SerialPort1.ReadByte = 6 Then
+                If SerialPort1.ReadByte = AscW(ACK) Then
                     Call Delay(100)
                     F.Show()
                     Dim data() As Byte = My.Computer.FileSystem.ReadAllBytes(mPath)
@@ -1241,7 +1241,7 @@ ErrorHandler:
                     For K = 0 To F.ProgressBar1.Maximum - 1
                         If K Mod 256 = 0 And K <> 0 Then
                             SerialPort1.ReadTimeout = 5000
-                            If SerialPort1.ReadByte <> 6 Then
+                            If SerialPort1.ReadByte <> AscW(ACK) Then
                                 Select Case My.Application.Culture.EnglishName
                                     Case "Chinese (Taiwan)"
                                         MsgBox("無法建立連線！   " & ControlChars.CrLf & "請檢查連接線路以及  " & ControlChars.CrLf & "確認 BCP-8000 是否正常開機與設定。")
@@ -1259,7 +1259,7 @@ ErrorHandler:
                         F.ProgressBar1.Value = K
                     Next
                     SerialPort1.ReadTimeout = 10000
-                    If SerialPort1.ReadByte() <> 6 Then
+                    If SerialPort1.ReadByte() <> AscW(ACK) Then
                         F.Close()
                         If SerialPort1.IsOpen Then SerialPort1.Close()
                         Return False
@@ -1287,7 +1287,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "I")
             SerialPort1.ReadTimeout = 10000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(100)
                 F.Show()
                 Dim data() As Byte = My.Computer.FileSystem.ReadAllBytes(mPath)
@@ -1310,7 +1310,7 @@ ErrorHandler:
                     F.ProgressBar1.Value = K
                 Next
                 SerialPort1.ReadTimeout = 10000
-                If SerialPort1.ReadByte() <> 6 Then
+                If SerialPort1.ReadByte() <> AscW(ACK) Then
                     F.Close()
                     If SerialPort1.IsOpen Then SerialPort1.Close()
                     Return False
@@ -1406,7 +1406,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "S")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte() = 6 Then
+            If SerialPort1.ReadByte() = AscW(ACK) Then
                 Delay(300)
                 SerialPort1.Write(mRV, 0, 13)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1485,7 +1485,7 @@ ErrorHandler:
                 End If
             Loop
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 rt = My.Computer.Clock.TickCount
                 ' The length header is six characters.
                 Do While SerialPort1.BytesToRead <= 5
@@ -1616,7 +1616,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "P")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(B, 0, 2)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1661,7 +1661,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "Y")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(B, 0, 1)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1756,7 +1756,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "D")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(B, 0, 1)
                 If SerialPort1.IsOpen Then SerialPort1.Close()
@@ -1813,7 +1813,7 @@ ErrorHandler:
                 End If
             Loop
 
-            If SerialPort1.ReadByte <> 6 Then
+            If SerialPort1.ReadByte <> AscW(ACK) Then
                 If SerialPort1.IsOpen Then SerialPort1.Close()
                 Return "Communications Error"
             End If
@@ -1963,7 +1963,7 @@ ErrorHandler:
                 End If
             Loop
 
-            If SerialPort1.ReadByte <> 6 Then
+            If SerialPort1.ReadByte <> AscW(ACK) Then
                 If SerialPort1.IsOpen Then SerialPort1.Close()
                 Return "Communications Error"
             End If
@@ -1998,7 +1998,7 @@ ErrorHandler:
             SerialPort1.Write(mPass & Microsoft.VisualBasic.Space(10 - Len(mPass)) & "Z")
             SerialPort1.ReadTimeout = 3000
 
-            If SerialPort1.ReadByte = 6 Then
+            If SerialPort1.ReadByte = AscW(ACK) Then
                 Call Delay(300)
                 SerialPort1.Write(mKey)
                 R = My.Computer.Clock.TickCount
@@ -2010,7 +2010,7 @@ ErrorHandler:
                         Return False
                     End If
                 Loop
-                If SerialPort1.ReadByte <> 6 Then
+                If SerialPort1.ReadByte <> AscW(ACK) Then
                     If SerialPort1.IsOpen Then SerialPort1.Close()
                     Return False
                 Else
