@@ -94,11 +94,11 @@ Public Class ControlBCP8000
     ''' overwritten.
     ''' </summary>
     Function LoadVal(ByVal mFileName As String) As Boolean
-        Dim I As Integer, J As Integer, bM As String
+        Dim I As Integer, J As Integer, mSeparator As String
         ' These lines run before On Error is set. A missing file, or one shorter than three
         ' characters, therefore throws to the caller instead of returning False.
         Dim mF As String = My.Computer.FileSystem.ReadAllText(mFileName)
-        bM = mF.Substring(2, 1)
+        mSeparator = mF.Substring(2, 1)
         Dim bK() As Byte = {&H11, &H0, &HFF, &H3E, &H0, &H8, &H2, &H92, &H4, &H0, &H1, &H1, &HF7, &H3, &H0, &H18,
                             &H4, &H30, &H0, &H2, &H18, &H0, &H2, &H28, &H0, &H2, &H28, &H0, &H0, &H0, &H0, &H0,
                             &H80, &HF, &H33, &H44, &H0, &H0, &H2, &H1, &H80, &H0, &H1, &H0, &HFF, &H0, &H3F, &H0,
@@ -118,12 +118,12 @@ Public Class ControlBCP8000
         For I = 0 To 9
             dMenu(I).Esc = Val("&H" & Left(mF, 2))
             mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
-            dMenu(I).Caption = Microsoft.VisualBasic.Left(mF, InStr(mF, bM) - 1)
+            dMenu(I).Caption = Microsoft.VisualBasic.Left(mF, InStr(mF, mSeparator) - 1)
             mF = Microsoft.VisualBasic.Right(mF, Len(mF) - Len(dMenu(I).Caption) - 1)
             dMenu(I).Data = Val("&H" & Microsoft.VisualBasic.Left(mF, 2))
             mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
             For J = 0 To 9
-                dMenu(I).Item(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, bM) - 1)
+                dMenu(I).Item(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, mSeparator) - 1)
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - Len(dMenu(I).Item(J)) - 1)
                 dMenu(I).NextItem(J) = Val("&H" & Microsoft.VisualBasic.Left(mF, 2))
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
@@ -161,21 +161,21 @@ Public Class ControlBCP8000
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
                 dForm(I).MinLength(J) = Val("&H" & Microsoft.VisualBasic.Left(mF, 2))
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
-                dForm(I).Prompt(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, bM) - 1)
+                dForm(I).Prompt(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, mSeparator) - 1)
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - Len(dForm(I).Prompt(J)) - 1)
                 dForm(I).InitValue(J) = Val("&H" & Microsoft.VisualBasic.Left(mF, 2))
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
 
-                dForm(I).InitialValue(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, bM) - 1)
+                dForm(I).InitialValue(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, mSeparator) - 1)
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - Len(dForm(I).InitialValue(J)) - 1)
 
                 dForm(I).AddPrefix(J) = Val("&H" & Microsoft.VisualBasic.Left(mF, 2))
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
-                dForm(I).Prefix(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, bM) - 1)
+                dForm(I).Prefix(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, mSeparator) - 1)
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - Len(dForm(I).Prefix(J)) - 1)
                 dForm(I).AddSuffix(J) = Val("&H" & Microsoft.VisualBasic.Left(mF, 2))
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
-                dForm(I).Suffix(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, bM) - 1)
+                dForm(I).Suffix(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, mSeparator) - 1)
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - Len(dForm(I).Suffix(J)) - 1)
                 dForm(I).ReadPartialBarcode(J) = Val("&H" & Microsoft.VisualBasic.Left(mF, 2))
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - 3)
@@ -262,7 +262,7 @@ Public Class ControlBCP8000
         Next I
         For I = 0 To 9
             For J = 0 To 7
-                dForm(I).LeadCode(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, bM) - 1)
+                dForm(I).LeadCode(J) = Microsoft.VisualBasic.Left(mF, InStr(mF, mSeparator) - 1)
                 mF = Microsoft.VisualBasic.Right(mF, Len(mF) - Len(dForm(I).LeadCode(J)) - 1)
             Next J
         Next I
@@ -1789,7 +1789,7 @@ ErrorHandler:
     Public Shared P(64) As Byte
     Public Function UserList(ByVal mPass As String) As String
         Dim I As Integer, J As Integer, mS As String
-        Dim Progress As New sfrmUserList
+        Dim UserListDialog As New sfrmUserList
         Dim rt As Object
         Dim mChanged As Boolean
         If Len(mPass) > 10 Then Return "Invalid Password"
@@ -1919,8 +1919,8 @@ ErrorHandler:
 
             ' Cancelling the dialog returns before anything is written to the terminal.
             If Not mChanged Then
-                Progress.ShowDialog()
-                If Progress.DialogResult = DialogResult.Cancel Then
+                UserListDialog.ShowDialog()
+                If UserListDialog.DialogResult = DialogResult.Cancel Then
                     If SerialPort1.IsOpen Then SerialPort1.Close()
                     Return "Cancel"
                 End If

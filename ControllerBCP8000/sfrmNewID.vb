@@ -25,15 +25,15 @@ Public Class sfrmNewID
         Me.Close()
     End Sub
 
-    Private Sub Dialog1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim a As String = My.Application.Culture.EnglishName
+    Private Sub sfrmNewID_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim mCulture As String = My.Application.Culture.EnglishName
         ' Match is on the exact English culture name; any other culture shows the English texts.
-        If a = "Chinese (Taiwan)" Then
+        If mCulture = "Chinese (Taiwan)" Then
             Me.Label1.Text = "新用戶帳號："
             Me.Label2.Text = "工作區："
             Me.OK_Button.Text = "確定"
             Me.Cancel_Button.Text = "離開"
-        ElseIf a = "Chinese (People's Republic of China)" Then
+        ElseIf mCulture = "Chinese (People's Republic of China)" Then
             Me.Label1.Text = "新用户账号："
             Me.Label2.Text = "工作区："
             Me.OK_Button.Text = "确定"
