@@ -57,7 +57,6 @@ Public Class FormArchive
             SuffixLength(i) = 0 '無此項
             FixDataLength(i) = 0 '無此項
             PrefixLength(i) = 0 '無此項
-            SuffixLength(i) = 0 '無此項
             ReadPartialBarcode(i) = 0 '無此項
             BarcodeStartPosition(i) = 1 '無此項
             BarcodeMaxLength(i) = 0 '無此項
